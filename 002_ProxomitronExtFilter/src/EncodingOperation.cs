@@ -47,8 +47,7 @@ namespace EncodingOperation
                 encoding = Detect(bytes);
             }
             Encoding enc = GetEncoding(encoding);
-            byte[] preamble = enc.GetPreamble();
-            int start = preamble.Length > 0 && bytes.Take(preamble.Length).SequenceEqual(preamble) ? preamble.Length : 0;
+            int start = PreambleLength(bytes, enc);
             return enc.GetString(bytes, start, bytes.Length - start);
         }
 
@@ -72,9 +71,10 @@ namespace EncodingOperation
 
         static EncodingJP Detect(byte[] b)
         {
-            if (b.Length >= 3 && b[0] == 0xEF && b[1] == 0xBB && b[2] == 0xBF) return EncodingJP.UTF8;
-            if (b.Length >= 2 && b[0] == 0xFF && b[1] == 0xFE) return EncodingJP.UTF16LE;
-            if (b.Length >= 2 && b[0] == 0xFE && b[1] == 0xFF) return EncodingJP.UTF16BE;
+            foreach (EncodingJP withBom in new[] { EncodingJP.UTF8, EncodingJP.UTF16LE, EncodingJP.UTF16BE })
+            {
+                if (PreambleLength(b, GetEncoding(withBom)) > 0) return withBom;
+            }
             // ISO-2022-JP switches character sets with ESC $ and ESC ( sequences.
             for (int i = 0; i + 1 < b.Length; i++)
             {
@@ -89,6 +89,13 @@ namespace EncodingOperation
             {
             }
             return IsEuc(b) ? EncodingJP.EUC : EncodingJP.SJIS;
+        }
+
+        /// <summary>The length of the encoding's byte order mark when the bytes begin with it, else 0.</summary>
+        static int PreambleLength(byte[] bytes, Encoding enc)
+        {
+            byte[] preamble = enc.GetPreamble();
+            return preamble.Length > 0 && bytes.Take(preamble.Length).SequenceEqual(preamble) ? preamble.Length : 0;
         }
 
         /// <summary>
