@@ -23,13 +23,12 @@ namespace ProxomitronExtFilter
         {
             string[] args = System.Environment.GetCommandLineArgs();
             string strArg;
-            string[] arg = args;
             int argID;
             
             // Element 0 of GetCommandLineArgs is the program path, so it is compared too. The
             // match is case-sensitive, so only the exact word "setup" counts.
-            for (argID = 0; argID < arg.Length; argID++) {
-                strArg = arg[argID];
+            for (argID = 0; argID < args.Length; argID++) {
+                strArg = args[argID];
                   if (Operators.CompareString(strArg, "setup", false) == 0) {
                     SetupMode = true;
                 }
