@@ -56,7 +56,7 @@ namespace ProxomitronExtFilter
                     Encoding = EncodingOperation.EncodingJP.AutoDetect;
                     tmpFilter = EncodingOperation.TextFileEncoding.LoadFromFile(filepath, ref Encoding, true, out ReadFail);
                     if (ReadFail) {
-                        Console.WriteLine((("「" + filepath) + "」の読み込みに失敗しました。"));
+                        Console.WriteLine("「" + filepath + "」の読み込みに失敗しました。");
                         Console.WriteLine("何かキーを押すと終了します...");
                         Console.ReadKey(false);
                         // EndApp ends the process, so the code after this point never runs with a
@@ -65,7 +65,7 @@ namespace ProxomitronExtFilter
                     }
                 }
                 else {
-                    Console.WriteLine((("「" + filepath) + "」が見つかりませんでした。"));
+                    Console.WriteLine("「" + filepath + "」が見つかりませんでした。");
                     Console.WriteLine("何かキーを押すと終了します...");
                     Console.ReadKey(false);
                     ProjectData.EndApp();
@@ -79,7 +79,7 @@ namespace ProxomitronExtFilter
                     Encoding = EncodingOperation.EncodingJP.AutoDetect;
                     tmpFilterAdd = EncodingOperation.TextFileEncoding.LoadFromFile(filepath, ref Encoding, true, out ReadFail);
                     if (ReadFail) {
-                        Console.WriteLine((("「" + filepath) + "」の読み込みに失敗しました。"));
+                        Console.WriteLine("「" + filepath + "」の読み込みに失敗しました。");
                         Console.WriteLine("何かキーを押すと終了します...");
                         Console.ReadKey(false);
                         ProjectData.EndApp();
@@ -100,7 +100,7 @@ namespace ProxomitronExtFilter
                             WebPageFilterResult = true;
                         }
                         catch (Exception) {
-                            Console.WriteLine((("「" + filepath) + "」の挿入に失敗しました。"));
+                            Console.WriteLine("「" + filepath + "」の挿入に失敗しました。");
                             Console.WriteLine("何かキーを押すと終了します...");
                             Console.ReadKey(false);
                             ProjectData.EndApp();
@@ -112,7 +112,7 @@ namespace ProxomitronExtFilter
                     Encoding = EncodingOperation.EncodingJP.AutoDetect;
                     tmpFilterAdd = EncodingOperation.TextFileEncoding.LoadFromFile(filepath, ref Encoding, true, out ReadFail);
                     if (ReadFail) {
-                        Console.WriteLine((("「" + filepath) + "」の読み込みに失敗しました。"));
+                        Console.WriteLine("「" + filepath + "」の読み込みに失敗しました。");
                         Console.WriteLine("何かキーを押すと終了します...");
                         Console.ReadKey(false);
                         ProjectData.EndApp();
@@ -129,7 +129,7 @@ namespace ProxomitronExtFilter
                             HeaderFilterResult = true;
                         }
                         catch (Exception) {
-                            Console.WriteLine((("「" + filepath) + "」の挿入に失敗しました。"));
+                            Console.WriteLine("「" + filepath + "」の挿入に失敗しました。");
                             Console.WriteLine("何かキーを押すと終了します...");
                             Console.ReadKey(false);
                             ProjectData.EndApp();
@@ -152,7 +152,7 @@ namespace ProxomitronExtFilter
                             }
                     }
                     else {
-                        Console.WriteLine((("「" + filepath) + "」の保存に失敗しました。"));
+                        Console.WriteLine("「" + filepath + "」の保存に失敗しました。");
                         Console.WriteLine("何かキーを押すと終了します...");
                         Console.ReadKey(false);
                         ProjectData.EndApp();
