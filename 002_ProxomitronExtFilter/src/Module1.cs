@@ -29,7 +29,7 @@ namespace ProxomitronExtFilter
             // match is case-sensitive, so only the exact word "setup" counts.
             for (argID = 0; argID < args.Length; argID++) {
                 strArg = args[argID];
-                  if (Operators.CompareString(strArg, "setup", false) == 0) {
+                if (Operators.CompareString(strArg, "setup", false) == 0) {
                     SetupMode = true;
                 }
             }
@@ -40,7 +40,7 @@ namespace ProxomitronExtFilter
             // a null from a closed input, ends Main with no output.
             if (!SetupMode) {
                 NormalMode = true;
-                  Console.Write("外部フィルタファイルを統合してもよろしいですか？(y/n) : ");
+                Console.Write("外部フィルタファイルを統合してもよろしいですか？(y/n) : ");
                 YN = Console.ReadLine();
                 if ((Operators.CompareString(YN, "y", false) == 0) || (Operators.CompareString(YN, "Y", false) == 0)) {
                     SetupMode = true;
@@ -49,9 +49,9 @@ namespace ProxomitronExtFilter
             if (SetupMode) {
                 string tmpFilter = "";
                 string tmpFilterAdd = "";
-                        EncodingOperation.EncodingJP Encoding = EncodingOperation.EncodingJP.SJIS;
+                EncodingOperation.EncodingJP Encoding = EncodingOperation.EncodingJP.SJIS;
                 string filepath;
-                       filepath = "default.cfg";
+                filepath = "default.cfg";
                 if (File.Exists(filepath)) {
                     Encoding = EncodingOperation.EncodingJP.AutoDetect;
                     tmpFilter = EncodingOperation.TextFileEncoding.LoadFromFile(filepath, ref Encoding, true, out ReadFail);
@@ -69,7 +69,7 @@ namespace ProxomitronExtFilter
                     Console.WriteLine("何かキーを押すと終了します...");
                     Console.ReadKey(false);
                     ProjectData.EndApp();
-                  }
+                }
                 // Keep the detected encoding of default.cfg now, because Encoding is passed by ref
                 // and gets overwritten by each later load. The save below writes the file back in
                 // this encoding.
@@ -141,15 +141,15 @@ namespace ProxomitronExtFilter
                 // rewritten unchanged.
                 if (WebPageFilterResult || HeaderFilterResult) {
                     filepath = "default.cfg";
-                        if (EncodingOperation.TextFileEncoding.SaveToFile(filepath, tmpFilter, CfgEncoding)) {
+                    if (EncodingOperation.TextFileEncoding.SaveToFile(filepath, tmpFilter, CfgEncoding)) {
                         Console.WriteLine("外部フィルタファイルを統合しました。");
-                            // In setup mode, success returns without waiting for a key press, so
-                            // an installer is not held up.
-                            if(NormalMode) {
-                                 Console.WriteLine("何かキーを押すと終了します...");
-                                 Console.ReadKey(false);
-                                 ProjectData.EndApp();
-                            }
+                        // In setup mode, success returns without waiting for a key press, so
+                        // an installer is not held up.
+                        if (NormalMode) {
+                            Console.WriteLine("何かキーを押すと終了します...");
+                            Console.ReadKey(false);
+                            ProjectData.EndApp();
+                        }
                     }
                     else {
                         Console.WriteLine("「" + filepath + "」の保存に失敗しました。");
